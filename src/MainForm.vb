@@ -90,6 +90,7 @@ Public Class MainForm
                 _doc2sim = New PNMLDocumentToSimulate(doc, AddressOf reflectSimulationStart, AddressOf reflectSimulationHalt, AddressOf stopCriterionMet, Me)
             Catch ex As Exception
                 logError("Error (bug) setting up the simulation: " & ex.Message)
+                MessageBox.Show(_errors(_errors.Count - 1), gbInitializationError.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
         ' Any logged error closes the form instead of showing the simulation.
