@@ -118,7 +118,7 @@ Public Class MainForm
             ' With no argument or more than one, fileName stays empty and is passed to the
             ' importer as it is.
             If args.Length = 2 Then
-                fileName = CStr(args.GetValue(1))
+                fileName = args(1)
             End If
         Catch ex As Exception
         End Try
